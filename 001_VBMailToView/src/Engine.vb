@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports System.Text
 
-Module Engine
+Public Module Engine
     ''' <summary>
     ''' Each Alias is the exact exported stdcall name, and the number after @ is the byte count of
     ''' the arguments. Any change to the parameter list must change this suffix with it.

@@ -175,7 +175,8 @@ static char *header(const char *mail, const char *name)
     return NULL;
 }
 
-/* Adds the text from s to end, without blanks and quotes around it, to a field, after "; " when the field holds some already. */
+/* Adds the text from s to end, without the blanks and quotes around it, to a field, after "; "
+   when the field holds some already. */
 static void append(char *field, const char *s, const char *end)
 {
     size_t used = strlen(field);

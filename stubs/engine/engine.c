@@ -106,9 +106,8 @@ static void scan(Mailbox *m, const char *dir, int parent)
     if (n >= 0) free_names(names, n);
 }
 
-static int mail_count(int h, int f)
+static int mail_count(Folder *d)
 {
-    Folder *d = folder(h, f);
     char **names;
     int n = d ? entries(d->path, 0, &names) : -1;
     if (n >= 0) free_names(names, n);
@@ -282,8 +281,8 @@ int GetFolderCount(int h)
 
 int GetFolderProp(int h, int f, TFolderProp *prop)
 {
-    int count = mail_count(h, f);
     Folder *d = folder(h, f);
+    int count = mail_count(d);
     if (count < 0) return -1;
     memset(prop, 0, sizeof *prop);
     text(prop->Name, strrchr(d->path, '/') + 1);
@@ -297,7 +296,7 @@ int GetFolderProp(int h, int f, TFolderProp *prop)
 
 int GetMailCount(int h, int f)
 {
-    return mail_count(h, f);
+    return mail_count(folder(h, f));
 }
 
 int GetMailProp(int h, int f, int i, TMailProp *prop)

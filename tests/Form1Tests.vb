@@ -14,22 +14,27 @@ Public Class Form1Tests
         Return String.Join(", ", nodes.Cast(Of TreeNode)().Select(Function(n) n.Text & If(n.Nodes.Count > 0, " [" & Tree(n.Nodes) & "]", "")))
     End Function
 
-    ''' <summary>Clicks "Select mail message file to load..." and, in its dialog, opens file, or cancels when file is Nothing.</summary>
-    Private Shared Sub LoadFile(form As Form1, file As String)
+    ''' <summary>
+    ''' Clicks "Select mail message file to load..." and, in its dialog, opens file, or cancels when file is
+    ''' Nothing; answers a message box with OK and tells whether one was shown.
+    ''' </summary>
+    Private Shared Function LoadFile(form As Form1, file As String) As Boolean
+        Dim message As Boolean
         Dim timer As New Timer With {.Interval = 200}
         AddHandler timer.Tick,
             Sub()
-                Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot form)
+                Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot form AndAlso f.Visible)
                 If dialog Is Nothing Then Return
-                timer.Stop()
                 Dim controls = AllControls(dialog)
-                If file IsNot Nothing Then controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                controls.OfType(Of Button)().First(Function(b) b.Text = If(file Is Nothing, "Cancel", "Open")).PerformClick()
+                Dim name As ComboBox = controls.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                If name Is Nothing Then message = True Else If file IsNot Nothing Then name.Text = file
+                controls.OfType(Of Button)().First(Function(b) b.Text = If(name Is Nothing, "OK", If(file Is Nothing, "Cancel", "Open"))).PerformClick()
             End Sub
         timer.Start()
         form.Button1.PerformClick()
         timer.Dispose()
-    End Sub
+        Return message
+    End Function
 
     Private Shared Function AllControls(parent As Control) As List(Of Control)
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c))).ToList()
@@ -65,10 +70,15 @@ Public Class Form1Tests
             LoadFile(form, message)
             Assert.Equal("Inbox (2) [Work (1)], Sent", Tree(form.TreeView1.Nodes))
             form.TreeView1.SelectedNode = form.TreeView1.Nodes(0).Nodes(0)
-            LoadFile(form, Nothing)
+            Assert.False(LoadFile(form, Nothing))
             Assert.Equal("Inbox (2) [Work (1)], Sent", Tree(form.TreeView1.Nodes))
-            LoadFile(form, message)
+            Assert.False(LoadFile(form, message))
             Assert.Equal("Inbox (2) [Work (2)], Sent", Tree(form.TreeView1.Nodes))
+            ' A failed load is told: here the folder Sent is gone from the disk.
+            form.TreeView1.SelectedNode = form.TreeView1.Nodes(1)
+            Directory.Delete(Path.Combine(Root, "MSOE/Sent"))
+            Assert.True(LoadFile(form, message))
+            Assert.Equal("Inbox (2) [Work (2)]", Tree(form.TreeView1.Nodes))
         End Using
     End Sub
 

@@ -7,7 +7,7 @@ Public Module Engine
     ''' the arguments. Any change to the parameter list must change this suffix with it.
     ''' </summary>
     Public Declare Function FindMailboxes Lib "engine.dll" Alias "FindMailboxes@4" ( ByVal Path As String )As Integer
-    Public Declare Function StopFindMailboxes Lib "engine.dll" Alias "StopFindMailboxes@0" ()
+    Public Declare Function StopFindMailboxes Lib "engine.dll" Alias "StopFindMailboxes@0" ()As Integer
     ''' <summary>
     ''' The engine gets only the buffer, with no size, so the StringBuilder's capacity must be set
     ''' large enough before the call. Declare marshals it as ANSI text.

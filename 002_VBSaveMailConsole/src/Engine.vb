@@ -15,7 +15,7 @@ Module Engine
     ''' </summary>
     Declare Ansi Function FindMailboxes Lib "engine.dll" Alias "FindMailboxes@4" (ByVal Path As String) As Integer
 
-    Declare Ansi Function StopFindMailboxes Lib "engine.dll" Alias "StopFindMailboxes@0" () As Object
+    Declare Ansi Function StopFindMailboxes Lib "engine.dll" Alias "StopFindMailboxes@0" () As Integer
 
     ''' <summary>
     ''' A StringBuilder argument is passed as a writable buffer sized by its Capacity, so capacity

@@ -73,7 +73,7 @@ Public Class Form1
         Dim i As Integer
         Dim FolderProp As Engine.TFolderProp
         GetFolderIndex = -1
-        For i = 0 To Engine.GetFolderCount(MailboxHandle)
+        For i = 0 To Engine.GetFolderCount(MailboxHandle) - 1
             Engine.GetFolderProp(MailboxHandle, i, FolderProp)
             If FolderProp.Id = FolderId Then
                 ' Returns the folder's Index field, not the loop position, because the import call
@@ -118,16 +118,25 @@ Public Class Form1
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+        ' The exclusive handle of the mailbox open now is closed, so that it can open again.
+        Engine.CloseMailbox(MailboxHandle)
         OpenSelectedMailbox()
     End Sub
 
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        If TreeView1.SelectedNode Is Nothing Then
+            MessageBox.Show("Select the folder to load the mail message into.")
+            Return
+        End If
         If OpenFileDialog1.ShowDialog <> DialogResult.OK Then Return
         Try
-            Engine.CreateMailFromFile(MailboxHandle, GetFolderIndex(TreeView1.SelectedNode.Tag), OpenFileDialog1.FileName)
+            If Engine.CreateMailFromFile(MailboxHandle, GetFolderIndex(TreeView1.SelectedNode.Tag), OpenFileDialog1.FileName) < 0 Then
+                MessageBox.Show("The mail message was not loaded.")
+            End If
         Catch ex As Exception
             ' may be aceessed for write error
+            MessageBox.Show("The mail message was not loaded: " & ex.Message)
         End Try
         ' The handle was opened exclusively, so it is closed before reopening, and the reopen also
         ' rereads the message counts. This runs whether or not the import threw.

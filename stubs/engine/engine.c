@@ -35,7 +35,7 @@ typedef struct {
 
 /* A folder's Id is its index + 1; parent is the parent's Id, 0 for a top-level folder. */
 typedef struct { char *path; int parent; } Folder;
-typedef struct { Folder *folders; int count; } Mailbox;
+typedef struct { Folder *folders; int count; char *dir; int exclusive; } Mailbox;
 
 static Mailbox *boxes[MAX_BOXES]; /* handle h is boxes[h - 1] */
 
@@ -238,21 +238,25 @@ int GetAllMailboxes(char *list)
     return count;
 }
 
-/* The access flag is not needed by a store of plain files. */
+/* Opened with access 255, exclusively, a mailbox opens no more until that handle is closed. */
 int OpenMailboxEx(const char *name, unsigned char access)
 {
     const char *root = getenv("ENGINE_MAILBOXES");
     char dir[PATH_MAX];
     struct stat st;
     int h = 1;
-    (void)access;
     /* Unregistered, only the demo mailbox MSOE opens. */
     if (!root || !name || strcmp(name, "MSOE") != 0) return -1;
     snprintf(dir, sizeof dir, "%s/MSOE", root);
     if (stat(dir, &st) != 0 || !S_ISDIR(st.st_mode)) return -1;
+    for (int i = 0; i < MAX_BOXES; i++)
+        if (boxes[i] && strcmp(boxes[i]->dir, dir) == 0 && (access == 255 || boxes[i]->exclusive))
+            return -1;
     while (h <= MAX_BOXES && boxes[h - 1]) h++;
     if (h > MAX_BOXES) return -1;
     boxes[h - 1] = calloc(1, sizeof(Mailbox));
+    boxes[h - 1]->dir = strdup(dir);
+    boxes[h - 1]->exclusive = access == 255;
     scan(boxes[h - 1], dir, 0);
     return h;
 }
@@ -268,6 +272,7 @@ int CloseMailbox(int h)
     if (!m) return -1;
     for (int i = 0; i < m->count; i++) free(m->folders[i].path);
     free(m->folders);
+    free(m->dir);
     free(m);
     boxes[h - 1] = NULL;
     return 0;

@@ -5,23 +5,23 @@ Imports System.Runtime.InteropServices
 Module Module1
     Sub Main()
         System.Console.WriteLine("MELVATIA Mail Processor - Outlook Express and Windows Mail mail messages exporter")
-        Dim ahandle, i, j As Integer
+        Dim MailboxHandle, i, j As Integer
         Dim MailProp As TMailProp
         Dim b() As String
-        ahandle = OpenMailbox("MSOE")
+        MailboxHandle = OpenMailbox("MSOE")
         ' Created before the loop because each message file is written into this folder; an
         ' existing folder is left as is.
         System.IO.Directory.CreateDirectory("C:\MailStore\")
 
-        For i = 0 To GetFolderCount(ahandle) - 1
-            For j = 0 To GetMailCount(ahandle, i) - 1
+        For i = 0 To GetFolderCount(MailboxHandle) - 1
+            For j = 0 To GetMailCount(MailboxHandle, i) - 1
                 ' Only messages whose properties load with result 0 are printed and saved.
-                If GetMailProp(ahandle, i, j, MailProp) = 0 Then
+                If GetMailProp(MailboxHandle, i, j, MailProp) = 0 Then
                     b = New String(5) {"From: ", MailProp.SenderName, " To: ", MailProp.RecipientNames, "  Subject: ", MailProp.Subject}
                     System.Console.WriteLine(String.Concat(b))
                     ' Folder and message indexes keep names unique for repeated senders, e.g.
                     ' folder 2, message 7 gives "..._2_7.eml".
-                    SaveMailToFile(ahandle, i, j, "C:\MailStore\" & FileNamePart(MailProp.SenderName) & "_" & i.ToString() & "_" & j.ToString() & ".eml")
+                    SaveMailToFile(MailboxHandle, i, j, "C:\MailStore\" & FileNamePart(MailProp.SenderName) & "_" & i.ToString() & "_" & j.ToString() & ".eml")
 
                 End If
             Next

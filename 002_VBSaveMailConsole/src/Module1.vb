@@ -7,7 +7,6 @@ Module Module1
         System.Console.WriteLine("MELVATIA Mail Processor - Outlook Express and Windows Mail mail messages exporter")
         Dim MailboxHandle, i, j As Integer
         Dim MailProp As TMailProp
-        Dim b() As String
         MailboxHandle = OpenMailbox("MSOE")
         ' Created before the loop because each message file is written into this folder; an
         ' existing folder is left as is.
@@ -17,8 +16,7 @@ Module Module1
             For j = 0 To GetMailCount(MailboxHandle, i) - 1
                 ' Only messages whose properties load with result 0 are printed and saved.
                 If GetMailProp(MailboxHandle, i, j, MailProp) = 0 Then
-                    b = New String(5) {"From: ", MailProp.SenderName, " To: ", MailProp.RecipientNames, "  Subject: ", MailProp.Subject}
-                    System.Console.WriteLine(String.Concat(b))
+                    System.Console.WriteLine("From: " & MailProp.SenderName & " To: " & MailProp.RecipientNames & "  Subject: " & MailProp.Subject)
                     ' Folder and message indexes keep names unique for repeated senders, e.g.
                     ' folder 2, message 7 gives "..._2_7.eml".
                     SaveMailToFile(MailboxHandle, i, j, "C:\MailStore\" & FileNamePart(MailProp.SenderName) & "_" & i.ToString() & "_" & j.ToString() & ".eml")

@@ -90,7 +90,7 @@ Public Class Form1
         Dim FolderProp As Engine.TFolderProp
         If ListBox1.SelectedIndex = -1 Then Exit Sub
         ' we open mailbox in exclusive mode(255) cause we insert messages
-        MailboxHandle = Engine.OpenMailboxEx(CStr(ListBox1.Items(ListBox1.SelectedIndex)), 255)
+        MailboxHandle = Engine.OpenMailboxEx(ListBox1.Items(ListBox1.SelectedIndex), 255)
         ' Cleared so that reopening does not duplicate nodes.
         TreeView1.Nodes.Clear()
         For i = 0 To Engine.GetFolderCount(MailboxHandle) - 1
